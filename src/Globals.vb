@@ -35,8 +35,8 @@ Module Globals
 
 
     Public Sub PrintLog(ByVal message As String, Optional ByVal eventmessage As EventLogEntryType = EventLogEntryType.Information)
-
-
+        EVLog.Source = "EDKB12WS"
+        EVLog.WriteEntry(message, eventmessage)
     End Sub
 
 End Module

@@ -308,7 +308,7 @@ Partial Module ModMain
             ' of that table breaks this.
             mydata = adorow(5)
             Dim l As Long
-            l = UBound(mydata)
+            l = mydata.Length
             Dim fs As New IO.FileStream(Filename, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
             fs.Write(mydata, 0, l)
             fs.Close()
@@ -726,7 +726,7 @@ Partial Module ModMain
             Dim mydata() As Byte
             mydata = adorow(2)
             Dim l As Long
-            l = UBound(mydata)
+            l = mydata.Length
             Dim fs As New IO.FileStream(Filename, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
             fs.Write(mydata, 0, l)
             fs.Close()
@@ -1943,7 +1943,7 @@ Partial Module ModMain
 
             Dim fs As New IO.FileStream(DokumentFilename, IO.FileMode.Open, IO.FileAccess.Read)
 
-            Dim myData(fs.Length) As Byte
+            Dim myData(fs.Length - 1) As Byte
             Try
                 fs.Read(myData, 0, fs.Length)
                 fs.Close()

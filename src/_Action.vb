@@ -33,6 +33,27 @@ Public Class Action
         End Try
     End Function
 
+    ''' <summary>
+    ''' Reads a request file: root element action with the children actionType (name or number),
+    ''' creatorTgNr, sourceApplication and parameters, whose parameter elements hold name and value.
+    ''' A file that IsValid rejects gives False.
+    ''' </summary>
+    Public Function Load(ByVal xmlImportFile As FileInfo) As Boolean
+        If Not IsValid(xmlImportFile) Then Return False
+        Dim xmlDokument As New XmlDocument
+        xmlDokument.XmlResolver = Nothing
+        xmlDokument.Load(xmlImportFile.FullName)
+        _actionType = [Enum].Parse(GetType(ActionType), xmlDokument.SelectSingleNode("action/actionType").InnerText)
+        _creatorTgNr = xmlDokument.SelectSingleNode("action/creatorTgNr").InnerText
+        _sourceApplication = xmlDokument.SelectSingleNode("action/sourceApplication").InnerText
+        Dim xmlParameterNodes As XmlNodeList = xmlDokument.SelectNodes("action/parameters/parameter")
+        ReDim _parameters(xmlParameterNodes.Count - 1)
+        For i As Integer = 0 To xmlParameterNodes.Count - 1
+            _parameters(i) = New Parameter(xmlParameterNodes(i).SelectSingleNode("name").InnerText, xmlParameterNodes(i).SelectSingleNode("value").InnerText)
+        Next
+        Return True
+    End Function
+
     Public Sub Destroy()
         Try
             ' The next access to a creates a fresh Action, so the earlier validation result is

@@ -2,7 +2,7 @@ Namespace edokadb
 
     ''' <summary>
     ''' Value holder for one application's configuration row, with every setting kept as a nullable
-    ''' SqlTypes value. No member in this class loads or saves the row.
+    ''' SqlTypes value. SelectOne loads the row; nothing here saves it.
     ''' </summary>
     Public Class clsApplikation
         Inherits clsDBInteractionBase
@@ -472,7 +472,9 @@ Namespace edokadb
 #End Region
 
 #Region " Methods "
-
+        Public Function SelectOne() As DataTable
+            Return Laden(Prozedur("pr_applikation_SelectOne", New SqlClient.SqlParameter("@applikationsnr", m_iApplikationsnr)))
+        End Function
 #End Region
 
     End Class

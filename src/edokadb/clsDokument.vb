@@ -881,5 +881,22 @@ Public Class clsDokument
         m_bBldossier = value
       End Set
     End Property
+    Public Function Insert() As Boolean
+      ProzedurMitAllenWerten("pr_dokument_Insert")
+      Return True
+    End Function
+    ''' <summary>
+    ''' Writes every property back to the row of sDokumentid.
+    ''' </summary>
+    Public Function Update() As Boolean
+      ProzedurMitAllenWerten("pr_dokument_Update")
+      Return True
+    End Function
+    ''' <summary>
+    ''' Reloads every property from the row of sDokumentid.
+    ''' </summary>
+    Public Function SelectOne() As DataTable
+      Return Laden(Prozedur("pr_dokument_SelectOne", New SqlClient.SqlParameter("@dokumentid", m_sDokumentid)))
+    End Function
 End Class
 End Namespace

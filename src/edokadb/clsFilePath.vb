@@ -128,6 +128,11 @@ Namespace edokadb
 
 #End Region
 
+		Public Function Insert() As Boolean
+			ProzedurMitAllenWerten("pr_statushistory_Insert")
+			Return True
+		End Function
+
 	End Class
 #End Region
 #Region "clsVorlagenfeld"
