@@ -76,7 +76,7 @@ Namespace edokadb
                         If IsDBNull(wert) Then
                             p.SetValue(Me, p.PropertyType.GetField("Null").GetValue(Nothing))
                         Else
-                            p.SetValue(Me, Activator.CreateInstance(p.PropertyType, Convert.ChangeType(wert, p.PropertyType.GetProperty("Value").PropertyType)))
+                            p.SetValue(Me, Activator.CreateInstance(p.PropertyType, System.Convert.ChangeType(wert, p.PropertyType.GetProperty("Value").PropertyType)))
                         End If
                     End If
                 Next
