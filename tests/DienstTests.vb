@@ -89,10 +89,10 @@ Public Class DienstTests
         Assert.Equal(7, meldung("mitarbeiter"))
         Assert.Equal("Dokument für Partner 4711 erstellt", meldung("betreff"))
         Assert.Equal("Das Dokument Typ " & (typ - 900000000) & " für Partner 4711 wurde erstellt.", meldung("meldung"))
-        Dim journal = Journal(stand)
-        Assert.Contains("EDKB12: Start ", journal)
-        Assert.Contains("EDKB12: Ende ", journal)
-        Assert.DoesNotContain("Fehler", journal)
+        Dim eintraege = Journal(stand)
+        Assert.Contains("EDKB12: Start ", eintraege)
+        Assert.Contains("EDKB12: Ende ", eintraege)
+        Assert.DoesNotContain("Fehler", eintraege)
     End Sub
 
     <Fact>
