@@ -28,7 +28,7 @@ start_backend() {
         as_postgres "$PGBIN/pg_ctl -D $PGDIR/data -l $PGDIR/log -w -o '-p $PGPORT -k $PGDIR -c listen_addresses=127.0.0.1' start" >/dev/null
     fi
     for db in edoka:src/sql/edoka.sql edoka_journale:src/sql/journale.sql; do
-        [ "${1:-}" = fresh ] && psql_pg -d postgres -c "DROP DATABASE IF EXISTS ${db%%:*}"
+        [ "${1:-}" = fresh ] && psql_pg -d postgres -c "DROP DATABASE IF EXISTS ${db%%:*} WITH (FORCE)"
         if [ -z "$(psql_pg -d postgres -tAc "SELECT 1 FROM pg_database WHERE datname = '${db%%:*}'")" ]; then
             psql_pg -d postgres -c "CREATE DATABASE ${db%%:*}"
             psql_pg -d "${db%%:*}" -f "${db#*:}"
@@ -50,7 +50,14 @@ test)
     start_backend fresh
     out=tests/bin/Debug/net48
     cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/* $out/
+    set +e
     mono $out/xunit.console.exe $out/EDKB12WS.Tests.dll -noappdomain -parallel none | tee /tmp/edkb12-tests.log
+    rc=${PIPESTATUS[0]}
+    set -e
+    # xunit's summary "Total: 12, Errors: 0, Failed: 0, Skipped: 0" as a plain closing line
+    grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' /tmp/edkb12-tests.log | tr -dc '0-9 \n' |
+        awk '{ printf "xunit: %d passed, %d failed, %d skipped\n", $1 - $2 - $3 - $4, $2 + $3, $4 }'
+    exit $rc
     ;;
 start)
     dotnet build -c Release stubs/SqlServer/SqlServer.vbproj -nologo -v q

@@ -8,16 +8,6 @@ Public Class DienstTests
     Private Const Vorlage As String = "PROTECTION|2|pw" & vbLf & "PAGE|Kopf" & vbLf & "FIELD|Kunde|||Pruefen" & vbLf &
         "PAGE|" & vbLf & "BOOKMARK|Betrag|" & vbLf & "FIELD|Ort|Bern||"
 
-    Private Class Dienst
-        Inherits EDKB12WS.Service1
-        Sub Starten()
-            OnStart(New String() {""})
-        End Sub
-        Sub Anhalten()
-            OnStop()
-        End Sub
-    End Class
-
     Private Shared Function Status(ByVal rowid As Integer) As Integer
         Return Wert("select status from edk_data where rowid = @p0", rowid)
     End Function
@@ -48,6 +38,8 @@ Public Class DienstTests
                 Thread.Sleep(200)
             Loop
             Assert.Equal(3, Status(rowid))
+            ' The tick enables the timer again once no request is left; stop after that.
+            Thread.Sleep(1000)
         Finally
             d.Anhalten()
         End Try

@@ -4,8 +4,6 @@ Imports System.Text
 ''' Test data in the document database, reached through the shipped settings like the service.
 ''' </summary>
 Module Testdaten
-    Private Dokumenttypen As Integer = 0
-
     Function Settings() As EDKB12WS.Parameters
         If Globals.Param Is Nothing Then Globals.Param = New EDKB12WS.Parameters()
         Directory.CreateDirectory(Globals.Param.WorkDir)
@@ -53,9 +51,7 @@ Module Testdaten
     ''' DokumentTypNr (with the offset Check_Umfeld subtracts).
     ''' </summary>
     Function Dokumenttyp(ByVal vorlage As String, Optional ByVal zuRetournieren As Boolean = False, Optional ByVal anwendungnr As Integer = 1) As Integer
-        Settings()
-        Dokumenttypen += 1
-        Dim nr As Integer = Dokumenttypen
+        Dim nr As Integer = Wert("select coalesce(max(dokumenttypnr), 0) + 1 from dokumenttyp")
         Tabelle("insert into applikation values (1, 'pw', 'Barcode 25i', 24) on conflict do nothing;" &
                 "insert into mitarbeiter values (7, 'TG7', 'Muster') on conflict do nothing;" &
                 "insert into mitarbeiter values (1, 'TG1', 'Support') on conflict do nothing;" &
@@ -88,8 +84,26 @@ Module Testdaten
         Return Wert("insert into edk_data (dateiname, edkdaten) values ('anfrage.xml', @p0) returning rowid", Encoding.UTF8.GetBytes(anfrage))
     End Function
 
+    ''' <summary>
+    ''' The service, started and stopped as the service control manager would.
+    ''' </summary>
+    Class Dienst
+        Inherits EDKB12WS.Service1
+        Sub Starten()
+            OnStart(New String() {""})
+        End Sub
+        Sub Anhalten()
+            OnStop()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' One timer tick: processes every waiting request. The tick enables the timer at its end,
+    ''' so the timer is stopped again.
+    ''' </summary>
     Sub Verarbeiten()
-        Dim dienst As New EDKB12WS.Service1
-        dienst.CheckTimer_Elapsed(Nothing, Nothing)
+        Dim d As New Dienst
+        d.CheckTimer_Elapsed(Nothing, Nothing)
+        d.Anhalten()
     End Sub
 End Module
