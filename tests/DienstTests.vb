@@ -75,7 +75,7 @@ Public Class DienstTests
         Assert.Contains("VARIABLE|Kunde|Hans Muster", text)
         Assert.Contains("PROTECTION|2|pw", text)
         Assert.Contains("MACRO|Pruefen", text)
-        Assert.Contains("MACRO|Makro1", text)
+        Assert.EndsWith("MACRO|Makro1" & vbLf, text)
         Dim meldung = Tabelle("select * from edk_meldung where dokumentid = @p0", id).Rows(0)
         Assert.Equal(3, meldung("status"))
         Assert.Equal(7, meldung("mitarbeiter"))
