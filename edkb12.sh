@@ -49,7 +49,8 @@ test)
     build
     start_backend fresh
     out=tests/bin/Debug/net48
-    cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/* $out/
+    pkgs=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+    cp "$pkgs"/xunit.runner.console/2.9.3/tools/net48/* $out/
     set +e
     mono $out/xunit.console.exe $out/EDKB12WS.Tests.dll -noappdomain -parallel none | tee /tmp/edkb12-tests.log
     rc=${PIPESTATUS[0]}
