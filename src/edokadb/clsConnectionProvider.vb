@@ -6,7 +6,6 @@ Namespace edokadb
     ''' close it afterwards; opening an open or closing a closed connection does nothing.
     ''' </summary>
     Public Class clsConnectionProvider
-        Implements IDisposable
 
         Private m_scoDBConnection As New SqlConnection
 
@@ -37,9 +36,5 @@ Namespace edokadb
             If m_scoDBConnection.State <> ConnectionState.Closed Then m_scoDBConnection.Close()
             Return True
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            m_scoDBConnection.Dispose()
-        End Sub
     End Class
 End Namespace
