@@ -65,7 +65,8 @@ start)
     dotnet build src/EDKB12WS.vbproj -nologo -v q
     start_backend
     mkdir -p /tmp/edkb12ws
-    exec mono src/bin/Debug/net48/EDKB12WS.exe
+    # mono-service stands where the service control manager does: it calls OnStart, and OnStop on SIGTERM
+    exec mono-service --debug src/bin/Debug/net48/EDKB12WS.exe
     ;;
 *) echo "usage: $0 test|start" >&2; exit 2 ;;
 esac

@@ -24,14 +24,10 @@ Public Class Service1
     <MTAThread()> _
     <System.Diagnostics.DebuggerNonUserCode()> _
     Shared Sub Main()
-        ' ServiceBase.Run is never called here. OnStart is invoked directly, and the endless sleep
-        ' loop only keeps the process alive while the timer thread works.
+        ' ServiceBase.Run hands the service to the service control manager (under Mono to
+        ' mono-service), which calls OnStart and OnStop and gets their reports.
         Dim svc As New Service1()
-        svc.OnStart(New String() {""})
-
-        While 1 > 0
-            System.Threading.Thread.Sleep(2000)
-        End While
+        System.ServiceProcess.ServiceBase.Run(svc)
     End Sub
 
     'Wird vom Komponenten-Designer benötigt.
@@ -67,15 +63,18 @@ Public Class Service1
         ' Elapsed runs on a pool thread; disabling the timer first stops another tick from picking
         ' up the same pending row while this loop is still working.
         CheckTimer.Enabled = False
-        RowId = Check_pendente_Dokumente()
-        ' Zero or a negative id means nothing is pending. The check repeats after each document,
-        ' so rows added meanwhile are handled in this same pass.
-        Do Until RowId <= 0
-            Generate_Dokument(RowId)
+        Try
             RowId = Check_pendente_Dokumente()
-        Loop
+            ' Zero or a negative id means nothing is pending. The check repeats after each document,
+            ' so rows added meanwhile are handled in this same pass.
+            Do Until RowId <= 0
+                Generate_Dokument(RowId)
+                RowId = Check_pendente_Dokumente()
+            Loop
 
-        CheckTimer.Enabled = True
+        Finally
+            CheckTimer.Enabled = True
+        End Try
     End Sub
 
     Protected Overrides Sub OnStop()
