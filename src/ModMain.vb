@@ -96,6 +96,11 @@ Partial Module ModMain
 
         Try
             RowId = row
+            ' Partner, creator and document id of the previous request must not reach this
+            ' request's message.
+            Partner = New edokadb.clsPartner
+            Mitarbeiter = New edokadb.clsMitarbeiter
+            Dokumentid = ""
             'Status des EDK_Data Datensatzes auf Status 1 (In Arbeit) setzen
             Set_EDK_Status(RowId, 1)
             ' The work file name contains the row id and a timestamp. The same base name plus
@@ -236,6 +241,7 @@ Partial Module ModMain
 
         Catch ex As Exception
             DivFnkt.InsertJournale("EDKB12: Fehler:: " + ex.Message, clsDivFnkt.Enum_InfoTyp.Information)
+            Set_EDK_Status(RowId, 2)
 
         End Try
 
@@ -284,9 +290,9 @@ Partial Module ModMain
         If Param.DebugMode Then
             DivFnkt.InsertJournale("EDKB12: Start Get_EDK_Data", clsDivFnkt.Enum_InfoTyp.Information)
         End If
+        Dim cnAdo As New Data.SqlClient.SqlConnection
         Try
 
-            Dim cnAdo As New Data.SqlClient.SqlConnection
             Dim cmAdo As Data.SqlClient.SqlDataAdapter
             cmAdo = New Data.SqlClient.SqlDataAdapter("select * from edk_data where rowid = " & Str(RowId), cnAdo)
 
@@ -316,6 +322,7 @@ Partial Module ModMain
             fs = Nothing
             cmAdo = Nothing
             myCB = Nothing
+            cnAdo.Close()
             cnAdo = Nothing
 
             If Param.DebugMode Then
@@ -325,6 +332,7 @@ Partial Module ModMain
             Return True
 
         Catch ex As Exception
+            cnAdo.Close()
             DivFnkt.InsertJournale("EDKB12::Fehler:: Get_EDK_Data::" + ex.Message, clsDivFnkt.Enum_InfoTyp.Fehler)
             If Param.DebugMode Then
                 DivFnkt.InsertJournale("EDKB12: Ende Get_EDK_Data (False)::" + ex.Message, clsDivFnkt.Enum_InfoTyp.Information)
@@ -746,6 +754,8 @@ Partial Module ModMain
             End If
             Return ""
 
+        Finally
+            cnAdo.Close()
         End Try
     End Function
 
@@ -777,7 +787,9 @@ Partial Module ModMain
                     Return 0
                 End If
             Catch ex As Exception
-                MsgBox(ex.Message)
+                DivFnkt.InsertJournale("EDKB12::Fehler:: Get_Applikationnr::" + ex.Message, clsDivFnkt.Enum_InfoTyp.Fehler)
+            Finally
+                edokacnAdo.Close()
             End Try
             edokamyCB = Nothing
             myDataTable = Nothing
@@ -1719,6 +1731,7 @@ Partial Module ModMain
         Try
 
             'Dokument aufmachen und entschützen
+            IsProtected = False
             If docword.ProtectionType <> -1 Then
                 ' The password comes from the application data loaded at the start of
                 ' Generate_Dokument.
@@ -1971,6 +1984,8 @@ Partial Module ModMain
 
                 End If
             Catch ex As Exception
+                DivFnkt.InsertJournale("EDKB12::Fehler:: Save_To_DB::" + ex.Message, clsDivFnkt.Enum_InfoTyp.Fehler)
+                doksnAdo.Close()
                 Return False
             End Try
 

@@ -18,8 +18,12 @@ Public Class clsDivFnkt
 
         conn.OpenConnection()
         ' The connection stays open only while the next counter value is fetched.
-        Dim MyNumber As Long = clsKeyTabelle.get_dbkey("dokument")
-        conn.CloseConnection(True)
+        Dim MyNumber As Long
+        Try
+            MyNumber = clsKeyTabelle.get_dbkey("dokument")
+        Finally
+            conn.CloseConnection(True)
+        End Try
         Generate_Key = "OFFEDK000"
         ' Str puts a leading space before non-negative numbers; the loops below strip it.
         auftragKey = Str(Microsoft.VisualBasic.Year(Now()))
@@ -113,8 +117,11 @@ Public Class clsDivFnkt
         clsjournaleintrag.cpMainConnectionProvider = connJournale
         Console.WriteLine(Message)
         connJournale.OpenConnection()
-        clsjournaleintrag.Insert()
-        connJournale.CloseConnection(True)
+        Try
+            clsjournaleintrag.Insert()
+        Finally
+            connJournale.CloseConnection(True)
+        End Try
         If sTyp = Enum_InfoTyp.Fehler Then
             Call Send_Message(Message)
         End If

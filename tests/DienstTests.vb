@@ -5,8 +5,8 @@ Imports System.Threading
 ''' The service's jobs, run through Service1 and ModMain against the database stand-in.
 ''' </summary>
 Public Class DienstTests
-    Private Const Vorlage As String = "PROTECTION|2|pw" & vbLf & "PAGE|Kopf" & vbLf & "FIELD|Kunde|||Pruefen" & vbLf &
-        "PAGE|" & vbLf & "BOOKMARK|Betrag|" & vbLf & "FIELD|Ort|Bern||"
+    Private Const Vorlage As String = "PROTECTION|2|pw" & vbLf & "PAGE|Kopf" & vbLf & "FIELD|Ort|Bern||" & vbLf &
+        "PAGE|" & vbLf & "BOOKMARK|Betrag|" & vbLf & "FIELD|Kunde|||Pruefen"
 
     Private Shared Function Status(ByVal rowid As Integer) As Integer
         Return Wert("select status from edk_data where rowid = @p0", rowid)
@@ -18,6 +18,14 @@ Public Class DienstTests
 
     Private Shared Function Datei(ByVal id As String) As String
         Return Encoding.UTF8.GetString(Wert("select dokument from doks where dokumentid = @p0", id))
+    End Function
+
+    Private Shared Function Abwarten(ByVal rowid As Integer) As Integer
+        Dim bis = Now.AddSeconds(60)
+        Do While Status(rowid) < 2 And Now < bis
+            Thread.Sleep(200)
+        Loop
+        Return Status(rowid)
     End Function
 
     <Fact>
@@ -32,12 +40,13 @@ Public Class DienstTests
             Assert.Contains("EDKB12 gestartet", log)
             Assert.Contains("Initial Catalog=edoka;User ID=edkb12;Password=*****", log)
             Assert.DoesNotContain("Password=edkb12", log)
-            Dim rowid = Einreihen(Anfrage(typ))
-            Dim bis = Now.AddSeconds(60)
-            Do While Status(rowid) < 2 And Now < bis
-                Thread.Sleep(200)
-            Loop
-            Assert.Equal(3, Status(rowid))
+            Assert.Equal(3, Abwarten(Einreihen(Anfrage(typ))))
+            ' An invalid request names no creator: status 2 and no message, not even to the
+            ' creator of the request before it; the service then goes on polling.
+            Dim meldungen = Wert("select count(*) from edk_meldung")
+            Assert.Equal(2, Abwarten(Einreihen("<action><parameters>")))
+            Assert.Equal(meldungen, Wert("select count(*) from edk_meldung"))
+            Assert.Equal(3, Abwarten(Einreihen(Anfrage(typ))))
             ' The tick enables the timer again once no request is left; stop after that.
             Thread.Sleep(1000)
         Finally
@@ -75,7 +84,7 @@ Public Class DienstTests
         Assert.Contains("VARIABLE|Kunde|Hans Muster", text)
         Assert.Contains("PROTECTION|2|pw", text)
         Assert.Contains("MACRO|Pruefen", text)
-        Assert.EndsWith("MACRO|Makro1" & vbLf, text)
+        Assert.EndsWith("MACRO|Makro1" & vbLf, text, StringComparison.Ordinal)
         Dim meldung = Tabelle("select * from edk_meldung where dokumentid = @p0", id).Rows(0)
         Assert.Equal(3, meldung("status"))
         Assert.Equal(7, meldung("mitarbeiter"))
@@ -85,6 +94,11 @@ Public Class DienstTests
         Assert.Contains("EDKB12: Start ", eintraege)
         Assert.Contains("EDKB12: Ende ", eintraege)
         Assert.DoesNotContain("Fehler", eintraege)
+        ' A template without protection stays unprotected after a protected one.
+        typ = Dokumenttyp(Vorlage.Substring(Vorlage.IndexOf(vbLf) + 1))
+        Einreihen(Anfrage(typ))
+        Verarbeiten()
+        Assert.StartsWith("PROTECTION|-1|" & vbLf, Datei(Dokument(typ)("dokumentid")))
     End Sub
 
     <Fact>
@@ -107,13 +121,6 @@ Public Class DienstTests
     End Sub
 
     <Fact>
-    Public Sub Ungueltige_Anfrage_gibt_Status_2()
-        Dim rowid = Einreihen("<action><parameters>")
-        Verarbeiten()
-        Assert.Equal(2, Status(rowid))
-    End Sub
-
-    <Fact>
     Public Sub Zu_retournierendes_Dokument_bekommt_Barcode_je_Seite()
         Dim typ = Dokumenttyp(Vorlage, zuRetournieren:=True)
         Einreihen(Anfrage(typ))
@@ -133,13 +140,19 @@ Public Class DienstTests
         Verarbeiten()
         Assert.EndsWith(".docx", Dokument(typ)("dokumentname"))
         Globals.Param.CheckOffice2010_Vorlage = True
+        Dim cs = Globals.Param.connectionstring
         Try
             typ = Dokumenttyp(Vorlage, anwendungnr:=4)
-            Einreihen(Anfrage(typ))
+            Dim rowid = Einreihen(Anfrage(typ))
+            ' With one connection in the pool, each step must close its own before the next opens.
+            Globals.Param.connectionstring = cs & ";Max Pool Size=1"
             Verarbeiten()
+            Globals.Param.connectionstring = cs
+            Assert.Equal(3, Status(rowid))
             Assert.EndsWith(".docm", Dokument(typ)("dokumentname"))
         Finally
             Globals.Param.CheckOffice2010_Vorlage = False
+            Globals.Param.connectionstring = cs
         End Try
     End Sub
 End Class
