@@ -23,7 +23,7 @@ Public Class Action
         Try
 
             Dim param As Parameter
-            For Each param In _Parameters
+            For Each param In _parameters
                 If param.Name = paramName Then
                     Return param
                 End If
@@ -56,8 +56,8 @@ Public Class Action
 
     Public Sub Destroy()
         Try
-            ' The next access to a creates a fresh Action, so the earlier validation result is
-            ' lost.
+            ' The next access to Instance creates a fresh Action, so the earlier validation
+            ' result is lost.
             _actionSingleton = Nothing
         Catch ex As Exception
             Throw ex
@@ -92,7 +92,6 @@ Public Class Action
             ' propagating. Both readers are closed on either path.
             validatingReader.Close()
             reader.Close()
-            _validationSuccess = False
             ' Do nothing we will fail later
             _validationSuccess = False
             Return _validationSuccess
@@ -102,8 +101,8 @@ Public Class Action
 
     Private Sub ValidationCallback(ByVal sender As Object, ByVal args As ValidationEventArgs)
         Try
-            ' Cleared before throwing so valtionOK reports the failure. The ActionException stops
-            ' reading at the first error.
+            ' Cleared before throwing so validationOK reports the failure. The ActionException
+            ' stops reading at the first error.
             _validationSuccess = False
             Debug.Write("Validation error: " & args.Message & Environment.NewLine)
             Throw New ActionException(1, "Fehler bei der Validierung")
@@ -116,13 +115,13 @@ Public Class Action
     ''' <summary>
     ''' Created on first access; all callers share this one instance until Destroy.
     ''' </summary>
-    Shared ReadOnly Property a() As Action
+    Shared ReadOnly Property Instance() As Action
         Get
             ' Erzeugung des Objekts beim ersten Zugriff,
             ' alternativ gleich bei der Deklaration: final As New Singleton
 
             If IsNothing(_actionSingleton) Then _actionSingleton = New Action
-            a = _actionSingleton
+            Instance = _actionSingleton
         End Get
     End Property
 #End Region
@@ -131,9 +130,9 @@ Public Class Action
     ''' <summary>
     ''' Holds the outcome of the last IsValid run only.
     ''' </summary>
-    Public ReadOnly Property valtionOK() As Boolean
+    Public ReadOnly Property validationOK() As Boolean
         Get
-            valtionOK = _validationSuccess
+            validationOK = _validationSuccess
         End Get
     End Property
 
@@ -157,7 +156,7 @@ Public Class Action
 
     Public ReadOnly Property Parameters() As Parameter()
         Get
-            Parameters = _Parameters
+            Parameters = _parameters
         End Get
     End Property
 #End Region

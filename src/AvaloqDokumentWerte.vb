@@ -5,7 +5,7 @@ Imports System.Xml
 Public Class AvaloqDokumentWerte
     Sub New()
     End Sub
-    Private arrDoukmentWerte As New ArrayList
+    Private arrDokumentWerte As New ArrayList
     Private objDokumentWert As AvaloqDokumentWert
 
     ''' <summary>
@@ -13,7 +13,7 @@ Public Class AvaloqDokumentWerte
     ''' </summary>
     Public Function init(ByVal xmlImportFile As FileInfo)
         Dim xmlDokument As XmlDocument
-        Dim xmlParamterNode As XmlNodeList
+        Dim xmlParameterNode As XmlNodeList
         Dim xmlDokumentWerteNode As XmlNode
 
         Try
@@ -22,12 +22,10 @@ Public Class AvaloqDokumentWerte
             xmlDokument.XmlResolver = Nothing
             xmlDokument.Load(xmlImportFile.FullName)
             ' The root element must be named action; any other document yields no entries.
-            xmlParamterNode = xmlDokument.SelectNodes("action/dokwerte/parameter")
-            If xmlParamterNode.Count > 0 Then
+            xmlParameterNode = xmlDokument.SelectNodes("action/dokwerte/parameter")
+            If xmlParameterNode.Count > 0 Then
 
-
-                Dim i As Integer = 0
-                For Each xmlDokumentWerteNode In xmlParamterNode
+                For Each xmlDokumentWerteNode In xmlParameterNode
                     Try
                         Dim sName As String
                         Dim sValue As String
@@ -37,12 +35,10 @@ Public Class AvaloqDokumentWerte
                         sName = xmlDokumentWerteNode.SelectSingleNode("name").InnerText
                         sValue = xmlDokumentWerteNode.SelectSingleNode("value").InnerText
                         objDokumentWert = New AvaloqDokumentWert(sName, sValue)
-                        arrDoukmentWerte.Add(objDokumentWert)
+                        arrDokumentWerte.Add(objDokumentWert)
                     Catch ex As Exception
 
                     End Try
-
-                    i = i + 1
                 Next
 
             End If
@@ -56,16 +52,16 @@ Public Class AvaloqDokumentWerte
         aDokwert = Nothing
         ' Scans the whole list, so with duplicate names the last match wins. Returns Nothing when
         ' no name matches.
-        For i As Integer = 0 To arrDoukmentWerte.Count - 1
-            If arrDoukmentWerte(i).name = name Then
-                aDokwert = arrDoukmentWerte(i)
+        For i As Integer = 0 To arrDokumentWerte.Count - 1
+            If arrDokumentWerte(i).name = name Then
+                aDokwert = arrDokumentWerte(i)
             End If
         Next
         Return aDokwert
     End Function
 
     Public Sub clearAvaloqDokumentWerte()
-        arrDoukmentWerte.Clear()
+        arrDokumentWerte.Clear()
     End Sub
 
 End Class
