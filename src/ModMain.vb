@@ -210,7 +210,6 @@ Partial Module ModMain
                 EDK_Data.Dispose()
                 EDK_Daten.Dispose()
                 DokType.Dispose()
-                DokType.Dispose()
                 OfficeVorlage.Dispose()
                 OfficeVorlageDatei.Dispose()
                 Partner.Dispose()
@@ -791,12 +790,6 @@ Partial Module ModMain
             Finally
                 edokacnAdo.Close()
             End Try
-            edokamyCB = Nothing
-            myDataTable = Nothing
-            edokacmAdo = Nothing
-            edokacnAdo.Close()
-            edokacnAdo = Nothing
-
             edokamyCB = Nothing
             myDataTable = Nothing
             edokacmAdo = Nothing
@@ -1708,11 +1701,6 @@ Partial Module ModMain
             objword.Visible = False
         End Try
 
-        Try
-
-        Catch
-        End Try
-
         Return True
 
 
@@ -1732,7 +1720,7 @@ Partial Module ModMain
 
             'Dokument aufmachen und entschützen
             IsProtected = False
-            If docword.ProtectionType <> -1 Then
+            If docword.ProtectionType <> Word.WdProtectionType.wdNoProtection Then
                 ' The password comes from the application data loaded at the start of
                 ' Generate_Dokument.
                 With docword
@@ -2246,9 +2234,6 @@ Partial Module ModMain
                             objword.Activate()
                         End Try
                         objword.Visible = True
-                        Try
-                        Catch
-                        End Try
                     Else
                         If Param.DebugMode Then
                             DivFnkt.InsertJournale("EDKB12: Start IDV_makros_bearbeiten:Makro: " & makros.Rows(rowindex)("makro"), clsDivFnkt.Enum_InfoTyp.Information)

@@ -108,8 +108,6 @@ Public Class clsDivFnkt
     End Enum
 
     Public Sub InsertJournale(ByVal Message As String, ByVal sTyp As Enum_InfoTyp)
-        If Not sTyp = Enum_InfoTyp.Keine Then
-        End If
         ' Every entry gets journal number -2. Only Fehler entries also trigger an error notice.
         clsjournaleintrag.iJournalnr = -2
         clsjournaleintrag.daDatumzeit = Now()
